@@ -55,7 +55,7 @@ Partial Public Class FrmRptGen01Menu
                         "       Left Join ActMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo " & vbCrLf &
                         "       Left Join codDepartName BD On BD.dptCode=IsNull(acmBgtUnitNo, acmWorkUnitNo) " & vbCrLf &
                         " Where 1=1  And ( M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "' And P.acpPayNo=" & intAcpPayNo & " And P.acpPayYear =" & intAcpPayYear & ") " & vbCrLf
-        strSql = strSql & " ) DS Order By OrderFlag Desc "
+        strSql = strSql & " ) DS Order By OrderFlag Desc " & If(parOrderTxt <> "", ", " & parOrderTxt, "")
 
 
         Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable(strSql, Nothing, Nothing, Nothing, -1)
@@ -167,6 +167,7 @@ Partial Public Class FrmRptGen01Menu
 
             strGroupNo = " GroupNo"
             intCopies = "2"
+            dt = CDC.GetGen01DT(intDefYear, strPrintParameters)
         ElseIf strRptFlag = "Gen03" Then
             Dim strWhere As String = ""
             With GridView1
@@ -184,6 +185,7 @@ Partial Public Class FrmRptGen01Menu
 
             strGroupNo = " GroupNo"
             intCopies = "2"
+            dt = CDC.GetGen03DT(intDefYear, strWhere)
         End If
 
         If Not dt Is Nothing Then
