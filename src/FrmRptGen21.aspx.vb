@@ -33,6 +33,8 @@ Public Class FrmRptGen21
         ' Val stores "0" when rptstyle is missing.
         strRptStyle = Val(Request.QueryString("rptstyle") & "") ' 0:直2:橫
 
+        FrmRptGen06.PrintExcel("Gen21", DB.ActReports.DAT.CDC.GetGen21DT(intAcmYear, intAcmNo))
+
     End Sub
 
 End Class
