@@ -155,8 +155,9 @@ Namespace Global.DB.ActReports.DAT
                                                        "  Where codCodeVer=@acmYear And oulLevel<=@oulLevel Order By oulOutlayCode",
                                                        New Hashtable From {{"@acmYear", parAcmYear}, {"@oulLevel", parOulLevel}})
                 For Each dr As DataRow In dt.Rows
+                    Dim strCode As String = dr("acvOutlayCode") & ""
                     For Each drOutlay As DataRow In dtOutlay.Rows
-                        If (dr("acvOutlayCode") & "").StartsWith(drOutlay("oulOutlayCode") & "") Then
+                        If strCode.StartsWith(drOutlay("oulOutlayCode") & "") Then
                             dr("acvOutlayCode") = drOutlay("oulOutlayCode")
                             dr("oulOutlayName") = drOutlay("oulOutlayName")
                         End If
