@@ -7,10 +7,14 @@ Public Class PaymentReportTests
         Me.site = site
     End Sub
 
-    ''' <summary>A report page for case S1 (acmNo 2) as the menu opens it.</summary>
+    ''' <summary>A report page with the keys the menu sends; more adds keys or replaces them.</summary>
     Friend Shared Function Report(ByVal site As SiteFixture, ByVal page As String, ByVal acmNo As Integer, ByVal payNo As Integer, ByVal more As String) As Browser.Answer
-        Return Browser.SignedIn(site).Get(page & "?acmYear=113&acmNo=" & acmNo & "&acmno1=0&acmNoPrv=0&acppayyear=113&acppayno=" & payNo &
-                                     "&acppayno1=0&page1qty=0&page2qty=0&rptstyle=0&AcpPayNoPrv=0&printaddvisa=0&" & more)
+        Dim keys As String = "acmYear=113&acmNo=" & acmNo & "&acmno1=0&acmNoPrv=0&acppayyear=113&acppayno=" & payNo &
+                             "&acppayno1=0&page1qty=0&page2qty=0&rptstyle=0&AcpPayNoPrv=0&printaddvisa=0"
+        For Each pair As String In more.Split("&"c)
+            keys = Text.RegularExpressions.Regex.Replace(keys, "(^|&)" & pair.Split("="c)(0) & "=[^&]*", "")
+        Next
+        Return Browser.SignedIn(site).Get(page & "?" & keys & "&" & more)
     End Function
 
     Private Shared Function Sorted(ByVal values As String()) As String()
