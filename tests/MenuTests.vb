@@ -42,6 +42,26 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub StageMWithSubCasesShowsOnlyTheSubCaseMessage()
+        Dim page = Browser.SignedIn(site).Get("FrmRptMenu.aspx?acmWordNum=Q8&visastage=M&acmno=8")
+        Assert.Empty(Forms(page))
+        Assert.Contains("id=""LBMsg1"">", page.Text)
+        Assert.DoesNotContain("id=""LBMsg"">", page.Text)
+        Assert.Equal({"Case01.xls"}, Forms(Browser.SignedIn(site).Get("FrmRptMenu.aspx?acmWordNum=Q8&visastage=M1&acmno=8&acmno1=1")))
+    End Sub
+
+    <Fact>
+    Public Sub ListOfAddedOtherCaseSendsPrintThisDataOnlyAndTheOutlayLevel()
+        Dim user = Browser.SignedIn(site)
+        Dim page = user.Get("FrmRptMenu.aspx?acmWordNum=O7&visastage=M&acmno=7")
+        Assert.Contains("name=""CBPrintThisDataOnly""", page.Text)
+        Assert.Contains("value=""Case01.xls"" checked=""checked""", page.Text)
+        page = user.Post(page, New Dictionary(Of String, String) From {{"RBRptList", "Case01.xls"}, {"CBPrintThisDataOnly", "on"}, {"rblOulLevel", "2"}, {"chkIsSumOul", "on"}, {"BtnList", "預覽"}})
+        Assert.Contains("&rptstyle=0&AcpPayNoPrv=0&printaddvisa=1&rptflag=Case01.xls&OulLevel=2&IsSumOul=True""", page.Text)
+        Assert.DoesNotContain("name=""CBPrintThisDataOnly""", user.Get("FrmRptMenu.aspx?acmWordNum=A1&visastage=M&acmno=1").Text)
+    End Sub
+
+    <Fact>
     Public Sub PrintWithExcelPutsTheFormAddressInTheFrame()
         Dim user = Browser.SignedIn(site)
         Dim page = user.Get("FrmRptMenu.aspx?acmWordNum=S1&visastage=P&acmno=2&acpPayYear=113&acpPayNo=1")

@@ -48,3 +48,10 @@ Insert Into actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMoney, acpM
     Values (113, 6, 113, 3, 0, 3000, '健檢費', '1');
 Insert Into actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvPlanCode, acvOutlayCode, acvPrePayFlag, acvMoney)
     Values (113, 6, 113, 3, 'P1', '111', '1', 1000), (113, 6, 113, 3, 'P1', '112', '1', 2000);
+
+-- Q8: a Case at M with a sub-case (actMain1) under its word number
+Insert Into actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmWorkUnitNo) Values (113, 8, 'Q8', 'Case', 'D01');
+Insert Into actMain1 (acmYear, acmNo, acmNo1, acmKidNum) Values (113, 8, 1, 'Case');
+
+-- O7: an Other case whose source word number is A1
+Insert Into actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmWorkUnitNo, acmSourWordNum) Values (113, 7, 'O7', 'Other', 'D01', 'A1');
