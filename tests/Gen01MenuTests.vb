@@ -57,6 +57,18 @@ Public Class Gen01MenuTests
     End Sub
 
     <Fact>
+    Public Sub Gen03PrintSumsTheTickedPaymentsPerPlanCode()
+        Dim user = Browser.SignedIn(site)
+        Dim page = user.Post(user.Get(MenuUrl.Replace("rptflag=Gen01", "rptflag=Gen03")), New Dictionary(Of String, String) From {{"DDLAcpPassFlag", "0"}, {"BtnList", "查詢"}})
+        Dim boxes = Regex.Matches(page.Text, "name=""(GridView1\$ctl\d+\$CBdgSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Dim report = user.Post(page, New Dictionary(Of String, String) From {{boxes(0), "on"}, {boxes(1), "on"}, {"BtnPrint", "列印"}})
+        Assert.Equal("Gen03.xls", report.FileName)
+        Assert.Equal({"P1", "P2", "P1"}, report.Column("acvPlanCode"))
+        Assert.Equal({"400", "180", "400"}, report.Column("Money"))
+        Assert.Equal({"1", "1", "2"}, report.Column("GroupNo"))
+    End Sub
+
+    <Fact>
     Public Sub MenuStopsWithoutUser()
         Assert.Contains("alert('請先登入系統。')", New Browser(site).Get(MenuUrl).Text)
     End Sub
