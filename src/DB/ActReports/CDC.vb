@@ -20,6 +20,8 @@ Namespace Global.DB.ActReports.DAT
                 strKinds.Add("@kind" & i)
                 parParams("@kind" & i) = parKinds(i)
             Next
+            ' A stage with no kinds keeps no line: SQL Server takes no empty In list.
+            If strKinds.Count = 0 Then strKinds.Add("Null")
             Dim strSql As String =
                 " Select V.acmYear, M.acmWordNum, V.acmNo, V.acpPayYear, V.acpPayNo, V.acpPayNo1, V.VisaKind " & vbCrLf &
                 "      , V.acvPlanCode, PC.plnPlanName, V.acvOutlayCode, OC.oulOutlayName " & vbCrLf &
