@@ -18,6 +18,11 @@ Public Class Gen01MenuTests
             .Select(Function(m) If(m.Groups(1).Value.Contains("checked"), "*", "") & m.Groups(2).Value & "/" & m.Groups(3).Value & "/" & m.Groups(4).Value).ToArray()
     End Function
 
+    ''' <summary>The names of the rows' tick boxes, in the grid's order.</summary>
+    Private Shared Function CheckBoxNames(ByVal page As Browser.Answer) As String()
+        Return Regex.Matches(page.Text, "name=""(GridView1\$ctl\d+\$CBdgSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+    End Function
+
     Private Function Listed(ByVal user As Browser, ByVal passFlag As String, ByVal memo As String) As Browser.Answer
         Return user.Post(user.Get(MenuUrl), New Dictionary(Of String, String) From {{"DDLAcpPassFlag", passFlag}, {"TBAcmMemo", memo}, {"BtnList", "查詢"}})
     End Function
@@ -43,7 +48,7 @@ Public Class Gen01MenuTests
     Public Sub PrintGivesTheTickedPaymentsLinesAVoucherEach()
         Dim user = Browser.SignedIn(site)
         Dim page = Listed(user, "0", "")
-        Dim boxes = Regex.Matches(page.Text, "name=""(GridView1\$ctl\d+\$CBdgSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Dim boxes = CheckBoxNames(page)
         Assert.Equal({"*S1/1/600", "S1/2/400", "S1-1/1/500"}, Rows(page))
         Dim report = user.Post(page, New Dictionary(Of String, String) From {{boxes(1), "on"}, {boxes(2), "on"}, {"CBFormat", "on"}, {"BtnPrint", "列印"}})
         Assert.Equal("Gen01.xls", report.FileName)
@@ -60,7 +65,7 @@ Public Class Gen01MenuTests
     Public Sub Gen03PrintSumsTheTickedPaymentsPerPlanCode()
         Dim user = Browser.SignedIn(site)
         Dim page = user.Post(user.Get(MenuUrl.Replace("rptflag=Gen01", "rptflag=Gen03")), New Dictionary(Of String, String) From {{"DDLAcpPassFlag", "0"}, {"BtnList", "查詢"}})
-        Dim boxes = Regex.Matches(page.Text, "name=""(GridView1\$ctl\d+\$CBdgSelect)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Dim boxes = CheckBoxNames(page)
         Dim report = user.Post(page, New Dictionary(Of String, String) From {{boxes(0), "on"}, {boxes(1), "on"}, {"BtnPrint", "列印"}})
         Assert.Equal("Gen03.xls", report.FileName)
         Assert.Equal({"P1", "P2", "P1"}, report.Column("acvPlanCode"))
