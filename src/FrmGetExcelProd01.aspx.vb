@@ -37,7 +37,7 @@ Public Class FrmRptProd01
         intPage2Qty = Val(Request.QueryString("page2qty") & "")
         strRptStyle = Request.QueryString("rptstyle")
         If intAcpPayNo > 0 Or intAcpPayNo1 > 0 Then
-            ActCDCProd01()
+            ActAcpPayProd01()
         Else
             ActCDCProd01()
         End If

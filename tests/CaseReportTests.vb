@@ -12,12 +12,13 @@ Public Class CaseReportTests
     End Function
 
     <Fact>
-    Public Sub Prod01GivesTheCaseHeadAndProductLinesAndProd04ItsOwnName()
+    Public Sub Prod01GivesTheCaseHeadAndProductLinesOrThePaymentsAndProd04ItsOwnName()
         Dim answer = Report("FrmRptProd01.aspx", 4, 0, "acmwordnum=R4&rptflag=Prod01.xls")
         Assert.Equal("Prod01.xls", answer.FileName)
         Assert.Equal({"R4"}, answer.Column("acmWordNum", 0))
         Assert.Equal(5, answer.Column("acdProdName", 1).Length)
         Assert.Equal("Prod04.xls", Report("FrmRptProd01.aspx", 4, 0, "rptflag=Prod04.xls").FileName)
+        Assert.Equal({"冷氣維修", "濾網"}, Report("FrmRptProd01.aspx", 2, 1, "rptflag=Prod01").Column("apdProdName"))
     End Sub
 
     <Fact>
