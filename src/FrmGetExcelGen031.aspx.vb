@@ -83,10 +83,10 @@ Public Class FrmRptGen031
             ' matching the log flag noted on strRptStyle.
             If strRptStyle = "0" Then
 
-                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strOtherRptFlag, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             Else
 
-                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strOtherRptFlag, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             End If
         Else
             ToolsFun.WebMsgFun.Show("無資料可列印")

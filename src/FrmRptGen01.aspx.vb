@@ -90,9 +90,9 @@ Public Class FrmRptGen01
             Next
 
             If strRptStyle = "0" Then
-                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag, strGroupByColumn, False)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag1, strGroupByColumn, False)
             Else
-                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag, strGroupByColumn, True)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strRptFlag1, strGroupByColumn, True)
             End If
 
         Else

@@ -48,9 +48,9 @@ Partial Public Class FrmRptGen03
 
         If dsPrint.Tables.Count > 0 AndAlso dsPrint.Tables(0).Rows.Count > 0 Then
             If strRptStyle = "0" Then
-                ExcelHelper.ShowExcelObj.ShowExcel(dsPrint, strRptFlag, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing) '列印檔案
+                ExcelHelper.ShowExcelObj.ShowExcel(dsPrint, strFileName, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing) '列印檔案
             Else
-                ExcelHelper.ShowExcelObj.ShowExcel(dsPrint, strRptFlag, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing) '列印檔案
+                ExcelHelper.ShowExcelObj.ShowExcel(dsPrint, strFileName, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing) '列印檔案
             End If
 
         Else

@@ -23,7 +23,7 @@ Public Class PaymentReportTests
 
     <Fact>
     Public Sub Gen01GivesThePaymentsVisaLinesAVoucherEach()
-        Dim answer = Report(site, "FrmRptGen01.aspx", 2, 0, "acmwordnum=S1&rptflag=Gen01.xls&VisaStage=P")
+        Dim answer = Report(site, "FrmRptGen01.aspx", 2, 0, "acmwordnum=S1&rptflag=Gen01&VisaStage=P")
         Assert.Equal("Gen01.xls", answer.FileName)
         Assert.Equal({"1", "1", "1", "2"}, answer.Column("GroupNo"))
         Assert.Equal({"100", "180", "300", "400"}, Sorted(answer.Column("Money")))
