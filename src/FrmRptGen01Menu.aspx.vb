@@ -44,7 +44,7 @@ Partial Public Class FrmRptGen01Menu
             strSql = strSql & "  And IsNull(P.acpPassFlag,'0')='" & Replace(DDLAcpPassFlag.SelectedValue, "'", "''") & "' " & vbCrLf
         End If
         If Trim(TBAcmMemo.Text) <> "" Then
-            strSql = strSql & " And  P.acpMemo Like '%" & Replace(TBAcmMemo.Text, "'", "''") & "' "
+            strSql = strSql & " And  P.acpMemo Like '%" & Replace(TBAcmMemo.Text, "'", "''") & "%' "
         End If
         strSql = strSql & " Union "
         strSql = strSql & " Select " & vbCrLf &

@@ -30,7 +30,7 @@ Public Class Gen01MenuTests
     <Fact>
     Public Sub ListKeepsThePassFlagAndMemoAndTicksTheCurrentPayment()
         Dim page = Listed(Browser.SignedIn(site), "0", "學分費")
-        Assert.Equal({"*S1/1/600", "S1-1/1/500"}, Rows(page))
+        Assert.Equal({"*S1/1/600", "S1/2/400", "S1-1/1/500"}, Rows(page))
     End Sub
 
     <Fact>
