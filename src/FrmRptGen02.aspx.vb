@@ -24,6 +24,7 @@ Partial Public Class FrmRptGen02
             intAcpPayNo1 = CInt(Request.QueryString("acpPayNo1"))
         Else
             Show("無資料可列印")
+            Exit Sub
         End If
 
         Dim ds As DataSet = New DataSet()
