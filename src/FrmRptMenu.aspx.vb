@@ -349,7 +349,7 @@ Public Class FrmRptMenu
                  "		 WHERE M.acmYear=" & intDefYear & " AND M.acmNo=" & intAcmNo & " AND P.acpPayYear=" & intAcpPayYear & " AND ISNULL(P.acpPayNoPrv, 0)=" & intAcpPayNoPrv & vbCrLf &
                  "        ) " & vbCrLf &
                  "       +(SELECT ISNULL(SUM(ISNULL(acvMoney,0)+ISNULL(acvAdjustMoney,0)),0) " & vbCrLf &
-                 "		 FROM actPay1 P LEFT JOIN actPayVisa1 PV ON P.acmYear=PV.acmYear AND P.acmNo=PV.acmNo AND P.acpPayYear=PV.acpPayYear AND P.acpPayNo=PV.acpPayNo " & vbCrLf &
+                 "		 FROM actPay1 P LEFT JOIN actPayVisa1 PV ON P.acmYear=PV.acmYear AND P.acmNo=PV.acmNo AND P.acpPayYear=PV.acpPayYear AND P.acpPayNo=PV.acpPayNo AND P.acpPayNo1=PV.acpPayNo1 " & vbCrLf &
                  "		 LEFT JOIN actMain M ON P.acmYear=M.acmYear AND P.acmNo=M.acmNo " & vbCrLf &
                  "		 WHERE M.acmYear=" & intDefYear & " AND M.acmNo=" & intAcmNo & " AND P.acpPayYear=" & intAcpPayYear & " AND ISNULL(P.acpPayNoPrv, 0)=" & intAcpPayNoPrv & vbCrLf &
                  "        ) AS FirstAcpPayNoPrvMoney " & vbCrLf &
@@ -362,7 +362,7 @@ Public Class FrmRptMenu
                  "        ,(SELECT ISNULL(MAX(Num),0) OutlayCodeNum FROM (SELECT acvPlanCode,COUNT(Num) as Num FROM (     " & vbCrLf &
                  "               SELECT acvPlanCode,acvOutlayCode as Num From actPayVisa WHERE acmYear=D1.acmYear AND ISNULL(acmNoPrv, acmNo)=D1.acmNo AND acpPayYear=ISNULL(D1.acpPayYear1, D1.acpPayYear) AND ISNULL(acpPayNoPrv, 0)=ISNULL(D1.acpPayNoPrv, 0) GROUP BY acvPlanCode,acvOutlayCode " & vbCrLf &
                  "               UNION   " & vbCrLf &
-                 "               SELECT acvPlanCode,acvOutlayCode as Num From actPayVisa WHERE acmYear=D1.acmYear AND ISNULL(acmNoPrv, acmNo)=D1.acmNo AND acpPayYear=ISNULL(D1.acpPayYear1, D1.acpPayYear) AND ISNULL(acpPayNoPrv, 0)=ISNULL(D1.acpPayNoPrv, 0) GROUP BY acvPlanCode,acvOutlayCode " & vbCrLf &
+                 "               SELECT acvPlanCode,acvOutlayCode as Num From actPayVisa1 WHERE acmYear=D1.acmYear AND ISNULL(acmNoPrv, acmNo)=D1.acmNo AND acpPayYear=ISNULL(D1.acpPayYear1, D1.acpPayYear) AND ISNULL(acpPayNoPrv, 0)=ISNULL(D1.acpPayNoPrv, 0) GROUP BY acvPlanCode,acvOutlayCode " & vbCrLf &
                  "        )as tb1 GROUP BY acvPlanCode )as tb )as OutlayCodeNum   " & vbCrLf &
                  "        ,MAX(D1.acmFormName) AS acmFormName " & vbCrLf &
                  "FROM " & vbCrLf &
