@@ -1,4 +1,4 @@
-''' <summary>Issue 2: the parts every page uses.</summary>
+''' <summary>The parts every page uses.</summary>
 <Collection("site")>
 Public Class BuildTests
     Private ReadOnly site As SiteFixture

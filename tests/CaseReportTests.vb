@@ -1,4 +1,4 @@
-''' <summary>Issue 6: the case and voucher reports through DB.ActReports.DAT.CDC, read back from the .xls.</summary>
+''' <summary>The case and voucher reports through DB.ActReports.DAT.CDC, read back from the .xls.</summary>
 <Collection("site")>
 Public Class CaseReportTests
     Private ReadOnly site As SiteFixture

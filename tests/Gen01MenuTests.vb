@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 Imports NPOI.HSSF.UserModel
 
-''' <summary>Issue 4: the batch menu lists the unit's payments, sorts them and prints the ticked ones.</summary>
+''' <summary>The batch menu lists the unit's payments, sorts them and prints the ticked ones.</summary>
 <Collection("site")>
 Public Class Gen01MenuTests
     Private Const MenuUrl As String = "FrmRptGen01Menu.aspx?acmno=2&acmno1=0&acppayno=1&acppayyear=113&acmkidNum=Study&acmWordNum=S1&rptflag=Gen01"

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Issue 3: the report menu lists the forms of a case and opens the chosen one.</summary>
+''' <summary>The report menu lists the forms of a case and opens the chosen one.</summary>
 <Collection("site")>
 Public Class MenuTests
     Private ReadOnly site As SiteFixture

@@ -1,4 +1,4 @@
-''' <summary>Issue 5: the payment reports through BL.Act.WS, read back from the .xls.</summary>
+''' <summary>The payment reports through BL.Act.WS, read back from the .xls.</summary>
 <Collection("site")>
 Public Class PaymentReportTests
     Private ReadOnly site As SiteFixture
