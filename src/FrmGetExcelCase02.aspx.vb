@@ -38,11 +38,11 @@ Public Class FrmRptCase02
     End Sub
 
     Private Sub ActCase02()
-        Dim connetionString As String = System.Web.Configuration.WebConfigurationManager.ConnectionStrings("SqlDbConnStr").ToString
+        Dim connectionString As String = System.Web.Configuration.WebConfigurationManager.ConnectionStrings("SqlDbConnStr").ToString
         Dim isHakka As Boolean = False
         ' The flag is true only when the configured SqlDbConnStr text contains "HPAGFC". It is
         ' passed on to GetCase02DT.
-        If connetionString.Contains("HPAGFC") Then
+        If connectionString.Contains("HPAGFC") Then
             isHakka = True
         End If
 

@@ -45,7 +45,7 @@ Public Class FrmRptProd01
 
     Private Sub ActCDCProd01()
         Dim aryParms As New SortedList
-        aryParms = DB.ActReports.DAT.CDC.GetPord01DT_NTPH(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
+        aryParms = DB.ActReports.DAT.CDC.GetProd01DT_NTPH(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
         Dim strOtherRptFlag As String = ""
         ' RptFlag must be present. Any extension after the first character is replaced, so
         ' "Prod01.xlsx" and "Prod01" both give "Prod01.xls".
@@ -66,7 +66,7 @@ Public Class FrmRptProd01
     Private Sub ActAcpPayProd01()
         Dim dt As DataTable
 
-        dt = DB.ActReports.DAT.CDC.GetAcpPayPord01DT(intAcmYear, intAcmNo, intAcpPayYear, intAcpPayNo, intAcpPayNo1, intAcmNo1, , strAcmWordNum, -1, , , , -1, intPage1Qty, intPage2Qty, strRptStyle)
+        dt = DB.ActReports.DAT.CDC.GetAcpPayProd01DT(intAcmYear, intAcmNo, intAcpPayYear, intAcpPayNo, intAcpPayNo1, intAcmNo1, , strAcmWordNum, -1, , , , -1, intPage1Qty, intPage2Qty, strRptStyle)
         ' 自訂備註 
         Dim strOtherRptFlag As String = ""
         Dim i As Integer

@@ -43,7 +43,7 @@ Public Class FrmRptProd03
     Private Sub ActCDCProd03()
         Dim dt As DataTable
 
-        dt = DB.ActReports.DAT.CDC.GetPord03DT(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
+        dt = DB.ActReports.DAT.CDC.GetProd03DT(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
         Dim strOtherRptFlag As String = ""
         ' RptFlag must be present. Any extension after the first character is replaced, so
         ' "Prod03.xlsx" and "Prod03" both give "Prod03.xls".

@@ -36,7 +36,7 @@ Public Class FrmRptGen01
     Dim strBgtDepCode As String
     Dim strWorkDepCode As String
     Dim strDefUserNo As String
-    Dim strDriectPrintFlag As String
+    Dim strDirectPrintFlag As String
     Dim strRptStyle As String = "0"
     Dim strVisaStage As String, strPrintAddVisaFlag As String = "0"
     Dim intAcmNo As Integer = 0
@@ -60,7 +60,7 @@ Public Class FrmRptGen01
 
         strAcmWordNum = Request.QueryString("acmWordNum") & ""
 
-        strDriectPrintFlag = Request.QueryString("directprint")
+        strDirectPrintFlag = Request.QueryString("directprint")
         strRptStyle = Val(Request.QueryString("rptstyle") & "")
 
         strVisaStage = Request.QueryString("VisaStage") & ""

@@ -87,7 +87,7 @@ Partial Public Class FrmRptGen01Menu
         Return strSelected
     End Function
 
-    Private Sub GridView1_RowDataBound(sender As Object, e As EventArgs) Handles GridView1.DataBound
+    Private Sub GridView1_DataBound(sender As Object, e As EventArgs) Handles GridView1.DataBound
         Dim i As Integer
         With GridView1
             For i = 0 To .Rows.Count - 1

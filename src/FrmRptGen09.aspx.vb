@@ -54,15 +54,15 @@ Public Class FrmRptGen09
     ''' <remarks></remarks>
     Private Sub PrintExcel()
 
-        Dim dt As New DataSet
+        Dim ds As New DataSet
 
-        dt = DB.ActReports.DAT.CDC.GetGen09DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
+        ds = DB.ActReports.DAT.CDC.GetGen09DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
 
         ' The field name is empty, unlike the "GroupNo" used for the single-table reports.
         Dim strPageBreakFieldName As String = ""
         ' Only the first table decides between export and the "no data" message. Later tables
         ' are exported even when empty.
-        If dt.Tables.Count > 0 AndAlso dt.Tables(0).Rows.Count > 0 Then
+        If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
 
             ' This assumes a dot and three letters. "Gen09.xls" becomes "Gen09", but
             ' "Gen09.xlsx" would leave "Gen09.".
@@ -72,13 +72,13 @@ Public Class FrmRptGen09
 
             ' The file name carries the table count. For example, "Gen09" with 3 tables gives
             ' "Gen09_3.xls".
-            strRptFlag = strRptFlag & "_" & dt.Tables.Count
+            strRptFlag = strRptFlag & "_" & ds.Tables.Count
             strRptFlag = strRptFlag & ".xls"
 
             If strRptStyle = "0" Then
-                ShowExcel(dt, strRptFlag, strPageBreakFieldName, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ShowExcel(ds, strRptFlag, strPageBreakFieldName, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             Else
-                ShowExcel(dt, strRptFlag, strPageBreakFieldName, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ShowExcel(ds, strRptFlag, strPageBreakFieldName, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             End If
 
         Else

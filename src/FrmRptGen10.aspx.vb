@@ -58,10 +58,10 @@ Public Class FrmRptGen10
     ''' <remarks></remarks>
     Private Sub PrintExcel()
 
-        Dim dt As New DataSet
+        Dim ds As New DataSet
 
         ' A nonzero AcmNoPrv replaces AcmNo as the start voucher, and 0 falls back to AcmNo.
-        dt = CDC.GetGen10DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag, strType)
+        ds = CDC.GetGen10DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag, strType)
 
         ' RptFlag is required, or IndexOf throws. A name with a dot after the first character
         ' keeps its extension; otherwise ".xls" is added, so "Gen10" becomes "Gen10.xls".
@@ -73,12 +73,12 @@ Public Class FrmRptGen10
 
         Dim strPageBreakFieldName As String = ""
         ' Only the first table decides between export and the "no data" message.
-        If dt.Tables.Count > 0 AndAlso dt.Tables(0).Rows.Count > 0 Then
+        If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
 
             If strRptStyle = "0" Then
-                ShowExcel(dt, strRptFlag, strPageBreakFieldName, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ShowExcel(ds, strRptFlag, strPageBreakFieldName, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             Else
-                ShowExcel(dt, strRptFlag, strPageBreakFieldName, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ShowExcel(ds, strRptFlag, strPageBreakFieldName, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             End If
 
         Else

@@ -39,7 +39,7 @@ Partial Public Class FrmRptGen11
         End If
 
         Dim listPage As List(Of String)
-        Dim dt As New DataSet
+        Dim ds As New DataSet
 
         ' VisaStage selects the pages: "P" prints 1 and 2, "PM" prints 2 and 3, and "P1"
         ' prints only 3. Any other value leaves the DataSet empty, so the "no data" message
@@ -48,13 +48,13 @@ Partial Public Class FrmRptGen11
             listPage = New List(Of String)(New String() {"1", "2"})
             ' A nonzero AcmNoPrv replaces AcmNo as the start voucher, and 0 falls back to
             ' AcmNo.
-            dt = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         ElseIf strVisaStage = "PM" Then
             listPage = New List(Of String)(New String() {"2", "3"})
-            dt = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         ElseIf strVisaStage = "P1" Then
             listPage = New List(Of String)(New String() {"3"})
-            dt = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         End If
 
         ' RptFlag must be present, since IIf evaluates IndexOf whatever the result. "Gen11"
@@ -62,12 +62,12 @@ Partial Public Class FrmRptGen11
         Dim strFileName As String = strRptFlag & IIf(strRptFlag.IndexOf(".") > 0, "", ".xls")
         Dim strPageBreakFieldName As String = "GroupNo"
         ' Only the first table decides between export and the "no data" message.
-        If dt.Tables.Count > 0 AndAlso dt.Tables(0).Rows.Count > 0 Then
+        If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
 
             If strRptStyle = "0" Then
-                ExcelHelper.ShowExcelObj.ShowExcel(dt, strFileName, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strFileName, Nothing, False, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             Else
-                ExcelHelper.ShowExcelObj.ShowExcel(dt, strFileName, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
+                ExcelHelper.ShowExcelObj.ShowExcel(ds, strFileName, Nothing, True, Nothing, True, Nothing, 1, 0, "1", Nothing, True, Nothing, Nothing, Nothing)
             End If
 
         Else

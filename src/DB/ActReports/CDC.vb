@@ -95,7 +95,7 @@ Namespace Global.DB.ActReports.DAT
         End Function
 
         ''' <summary>The case head (actMain, or actMain1 for acmNo1) and its product lines, paged.</summary>
-        Public Shared Function GetPord01DT_NTPH(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, Optional ByVal parUnused3 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused5 As Integer = -1, Optional ByVal parUnused6 As Object = Nothing, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parUnused8 As Object = Nothing, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As SortedList
+        Public Shared Function GetProd01DT_NTPH(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, Optional ByVal parUnused3 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused5 As Integer = -1, Optional ByVal parUnused6 As Object = Nothing, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parUnused8 As Object = Nothing, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As SortedList
             Dim parParams As New Hashtable From {{"@acmYear", parAcmYear}, {"@acmNo", parAcmNo}, {"@acmNo1", parAcmNo1}}
             Dim dtHead As DataTable
             If parAcmNo1 = 0 Then
@@ -114,7 +114,7 @@ Namespace Global.DB.ActReports.DAT
         End Function
 
         ''' <summary>The payment's product lines (actPayDtlProd) with the case's acmEtcPayment, paged.</summary>
-        Public Shared Function GetAcpPayPord01DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, ByVal parAcmNo1 As Integer, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused9 As Integer = -1, Optional ByVal parUnused10 As Object = Nothing, Optional ByVal parUnused11 As Object = Nothing, Optional ByVal parUnused12 As Object = Nothing, Optional ByVal parUnused13 As Integer = -1, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As DataTable
+        Public Shared Function GetAcpPayProd01DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, ByVal parAcmNo1 As Integer, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused9 As Integer = -1, Optional ByVal parUnused10 As Object = Nothing, Optional ByVal parUnused11 As Object = Nothing, Optional ByVal parUnused12 As Object = Nothing, Optional ByVal parUnused13 As Integer = -1, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As DataTable
             Return SetPageGroupNo(GetPayProdDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1), parPage1Qty, parPage2Qty)
         End Function
 
@@ -135,7 +135,7 @@ Namespace Global.DB.ActReports.DAT
         End Function
 
         ''' <summary>The meal request's lines (actDtlProd) with the case head, paged.</summary>
-        Public Shared Function GetPord03DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, Optional ByVal parUnused3 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused5 As Integer = -1, Optional ByVal parUnused6 As Object = Nothing, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parUnused8 As Object = Nothing, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As DataTable
+        Public Shared Function GetProd03DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, Optional ByVal parUnused3 As Object = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parUnused5 As Integer = -1, Optional ByVal parUnused6 As Object = Nothing, Optional ByVal parUnused7 As Object = Nothing, Optional ByVal parUnused8 As Object = Nothing, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parPage1Qty As Integer = 0, Optional ByVal parPage2Qty As Integer = 0, Optional ByVal parRptStyle As String = Nothing) As DataTable
             Return SetPageGroupNo(GetCaseProdDT(parAcmYear, parAcmNo, parAcmNo1), parPage1Qty, parPage2Qty)
         End Function
 
