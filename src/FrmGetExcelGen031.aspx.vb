@@ -49,33 +49,32 @@ Public Class FrmRptGen031
         If strVisaStage = "P" Then
             ' When AcmNoPrv is 0, the current plan number is used instead. Stage P passes the
             ' codes "1" and "2", PM passes "2" and "3", and P1 passes only "3".
-            ds = BLRptGen031.GetPrintData(CInt(intAcmYear),
-                                          If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv),
-                                          CInt(intAcpPayYear),
-                                          CInt(intAcpPayNo),
-                                          CInt(intAcpPayNoPrv), CInt(intAcmNo1), CInt(intAcpPayNo1),
+            ds = BLRptGen031.GetPrintData(intAcmYear,
+                                          If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv),
+                                          intAcpPayYear,
+                                          intAcpPayNo,
+                                          intAcpPayNoPrv, intAcmNo1, intAcpPayNo1,
                                           New List(Of String) From {"1", "2"})
             '覆核數＝上一批次覆核數 - 本批次負償覆核數本次情形
         ElseIf strVisaStage = "PM" Then
-            ds = BLRptGen031.GetPrintData(CInt(intAcmYear),
-                                          If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv),
-                                          CInt(intAcpPayYear),
-                                          CInt(intAcpPayNo),
-                                          CInt(intAcpPayNoPrv), CInt(intAcmNo1), CInt(intAcpPayNo1),
+            ds = BLRptGen031.GetPrintData(intAcmYear,
+                                          If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv),
+                                          intAcpPayYear,
+                                          intAcpPayNo,
+                                          intAcpPayNoPrv, intAcmNo1, intAcpPayNo1,
                                           New List(Of String) From {"2", "3"})
         ElseIf strVisaStage = "P1" Then
-            ds = BLRptGen031.GetPrintData(CInt(intAcmYear),
-                                          If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv),
-                                          CInt(intAcpPayYear),
-                                          CInt(intAcpPayNo),
-                                          CInt(intAcpPayNoPrv), CInt(intAcmNo1), CInt(intAcpPayNo1),
+            ds = BLRptGen031.GetPrintData(intAcmYear,
+                                          If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv),
+                                          intAcpPayYear,
+                                          intAcpPayNo,
+                                          intAcpPayNoPrv, intAcmNo1, intAcpPayNo1,
                                           New List(Of String) From {"3"})
         End If
         Dim strOtherRptFlag As String = strRptFlag & IIf(strRptFlag.IndexOf(".") > 0, "", ".xls")
 
         '輸出文件保存的實體路徑（download地址由webconfig中的獲取)---必填項，系統自動獲取保存路徑
         Dim ReportPath As String = ""
-        Dim GroupYesNoStr As String = "GroupNo"
         ' Any other VisaStage leaves ds as an empty DataSet with no tables, so the no-data message
         ' is shown instead of a file.
         If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then

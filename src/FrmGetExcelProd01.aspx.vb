@@ -44,8 +44,7 @@ Public Class FrmRptProd01
     End Sub
 
     Private Sub ActCDCProd01()
-        Dim aryParms As New SortedList
-        aryParms = DB.ActReports.DAT.CDC.GetProd01DT_NTPH(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
+        Dim aryParms As SortedList = DB.ActReports.DAT.CDC.GetProd01DT_NTPH(intAcmYear, intAcmNo, , strAcmWordNum, -1, , , , intAcmNo1, intPage1Qty, intPage2Qty, strRptStyle)
         Dim strOtherRptFlag As String = ""
         ' RptFlag must be present. Any extension after the first character is replaced, so
         ' "Prod01.xlsx" and "Prod01" both give "Prod01.xls".

@@ -39,8 +39,7 @@ Public Class FrmRptCash06
     End Sub
 
     Private Sub PrintExcel()
-        Dim ds As New System.Data.DataSet
-        ds = BL.Act.WS.BLRptCash06.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcmNo1)
+        Dim ds As System.Data.DataSet = BL.Act.WS.BLRptCash06.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcmNo1)
         If strRptFlag.IndexOf(".") > 0 Then
         Else
             strRptFlag &= ".xls"

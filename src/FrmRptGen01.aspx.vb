@@ -69,11 +69,11 @@ Public Class FrmRptGen01
         If intAcpPayYear = 0 Then intAcpPayYear = intAcmYear
         Dim ds As New System.Data.DataSet
         If strVisaStage = "P" Then
-            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"1", "2"}))
+            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"1", "2"}))
         ElseIf strVisaStage = "PM" Then
-            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"2", "3"}))
+            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"2", "3"}))
         ElseIf strVisaStage = "P1" Then
-            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"3"}))
+            ds = BL.Act.WS.BLRptGen01.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New List(Of String)(New String() {"3"}))
         End If
         Dim strRptFlag1 As String = strRptFlag
         strRptFlag1 &= IIf(strRptFlag1.IndexOf(".") > 0, "", ".xls")
@@ -104,8 +104,6 @@ Public Class FrmRptGen01
         Dim rowsCount As Integer
         Dim dtPlanCodeName As New System.Data.DataSet
         dtPlanCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT plnPlanCode as Code, plnPlanName FROM codPlanCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
-        Dim PlanCodeSeqN As Double
-        PlanCodeSeqN = 0
 
         For rowsCount = 0 To DetailDT.Rows.Count - 1
             DetailDT.Rows(rowsCount)("PrintPlanName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dtPlanCodeName, "|", DetailDT.Rows(rowsCount)("PrintPlanName") & ""), "3~4", "－"), "－", "　")
@@ -117,8 +115,6 @@ Public Class FrmRptGen01
         Dim rowsCount As Integer
         Dim dtOutlayCodeName As New System.Data.DataSet
         dtOutlayCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT oulOutlayCode as Code, oulOutlayName FROM codOutlayCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
-        Dim OutlayCodeSeqN As Double
-        OutlayCodeSeqN = 0
 
         For rowsCount = 0 To DetailDT.Rows.Count - 1
             DetailDT.Rows(rowsCount)("PrintOutlayName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dtOutlayCodeName, "|", DetailDT.Rows(rowsCount)("PrintOutlayName") & ""), "1~3", "－"), "－", "　")

@@ -27,8 +27,7 @@ Partial Public Class FrmRptGen02
             Exit Sub
         End If
 
-        Dim ds As DataSet = New DataSet()
-        ds = BL.Act.WS.BLRptGen02.GetPrintData(strAcmWordNum, intAcmYear, intAcmNoPrv, intAcmNo1, Nothing, intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcpPayNo1)
+        Dim ds As DataSet = BL.Act.WS.BLRptGen02.GetPrintData(strAcmWordNum, intAcmYear, intAcmNoPrv, intAcmNo1, Nothing, intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcpPayNo1)
 
         Dim dtDetail As DataTable = ds.Tables(0)
         If dtDetail.Rows.Count > 0 Then

@@ -36,14 +36,13 @@ Partial Public Class FrmRptGen03
 
         Dim dsPrint = New DataSet
         If strVisaStage = "P" Then
-            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"1", "2"}))
+            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"1", "2"}))
         ElseIf strVisaStage = "PM" Then
-            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"2", "3"}))
+            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"2", "3"}))
         ElseIf strVisaStage = "P1" Then
-            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"3"}))
+            dsPrint = BL.Act.WS.BLRptGen03.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, New Generic.List(Of String)({"3"}))
         End If
         Dim strFileName As String = strRptFlag & IIf(strRptFlag.IndexOf(".") > 0, "", ".xls")
-        Dim strTitle2 As String = ""
         Dim strGroupNo As String = "GroupNo"
 
         If dsPrint.Tables.Count > 0 AndAlso dsPrint.Tables(0).Rows.Count > 0 Then

@@ -54,11 +54,9 @@ Public Class FrmRptGen08
     ''' <remarks></remarks>
     Private Sub PrintExcel()
 
-        Dim dt As New DataTable
-
         ' A nonzero AcmNoPrv takes the place of AcmNo as the start voucher. A value of 0 falls
         ' back to AcmNo.
-        dt = DB.ActReports.DAT.CDC.GetGen08DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
+        Dim dt As DataTable = DB.ActReports.DAT.CDC.GetGen08DT(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
 
         ' RptFlag must be present, or IndexOf throws. A dot after the first character counts
         ' as an extension: "Gen08.xlsx" is kept as it is, and "Gen08" becomes "Gen08.xls".

@@ -54,9 +54,7 @@ Public Class FrmRptGen09
     ''' <remarks></remarks>
     Private Sub PrintExcel()
 
-        Dim ds As New DataSet
-
-        ds = DB.ActReports.DAT.CDC.GetGen09DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
+        Dim ds As DataSet = DB.ActReports.DAT.CDC.GetGen09DT(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag)
 
         ' The field name is empty, unlike the "GroupNo" used for the single-table reports.
         Dim strPageBreakFieldName As String = ""

@@ -58,10 +58,8 @@ Public Class FrmRptGen10
     ''' <remarks></remarks>
     Private Sub PrintExcel()
 
-        Dim ds As New DataSet
-
         ' A nonzero AcmNoPrv replaces AcmNo as the start voucher, and 0 falls back to AcmNo.
-        ds = CDC.GetGen10DT(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag, strType)
+        Dim ds As DataSet = CDC.GetGen10DT(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, strAcmWordNum, intAcpPayNo1, intAcmNo1, strVisaStage, strPrintAddVisaFlag, strType)
 
         ' RptFlag is required, or IndexOf throws. A name with a dot after the first character
         ' keeps its extension; otherwise ".xls" is added, so "Gen10" becomes "Gen10.xls".

@@ -48,13 +48,13 @@ Partial Public Class FrmRptGen11
             listPage = New List(Of String)(New String() {"1", "2"})
             ' A nonzero AcmNoPrv replaces AcmNo as the start voucher, and 0 falls back to
             ' AcmNo.
-            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         ElseIf strVisaStage = "PM" Then
             listPage = New List(Of String)(New String() {"2", "3"})
-            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         ElseIf strVisaStage = "P1" Then
             listPage = New List(Of String)(New String() {"3"})
-            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(Val(intAcmNoPrv & "") = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
+            ds = BL.Act.WS.BLRptGen11.GetPrintData(intAcmYear, If(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcpPayYear, intAcpPayNo, intAcpPayNoPrv, intAcmNo1, intAcpPayNo1, listPage)
         End If
 
         ' RptFlag must be present, since IIf evaluates IndexOf whatever the result. "Gen11"

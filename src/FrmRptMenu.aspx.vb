@@ -122,7 +122,6 @@ Public Class FrmRptMenu
                  "               )"
         rstQty = GetDbVal(strSql, Nothing, Nothing, Nothing, cmdTimeOut)
 
-        rstQty = Val(rstQty)
         Return rstQty
     End Function
 
