@@ -102,22 +102,22 @@ Public Class FrmRptGen01
 
     Public Function SetBookPlanCodeName(ByVal DetailDT As DataTable, Optional ByVal PK_Year As Integer = 0) As Object
         Dim rowsCount As Integer
-        Dim dtPlanCodeName As New System.Data.DataSet
-        dtPlanCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT plnPlanCode as Code, plnPlanName FROM codPlanCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
+        Dim dsPlanCodeName As New System.Data.DataSet
+        dsPlanCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT plnPlanCode as Code, plnPlanName FROM codPlanCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
 
         For rowsCount = 0 To DetailDT.Rows.Count - 1
-            DetailDT.Rows(rowsCount)("PrintPlanName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dtPlanCodeName, "|", DetailDT.Rows(rowsCount)("PrintPlanName") & ""), "3~4", "－"), "－", "　")
+            DetailDT.Rows(rowsCount)("PrintPlanName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dsPlanCodeName, "|", DetailDT.Rows(rowsCount)("PrintPlanName") & ""), "3~4", "－"), "－", "　")
         Next
         Return DetailDT
     End Function
 
     Public Function SetBookOutlayCodeName(ByVal DetailDT As DataTable, Optional ByVal PK_Year As Integer = 0) As Object
         Dim rowsCount As Integer
-        Dim dtOutlayCodeName As New System.Data.DataSet
-        dtOutlayCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT oulOutlayCode as Code, oulOutlayName FROM codOutlayCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
+        Dim dsOutlayCodeName As New System.Data.DataSet
+        dsOutlayCodeName.Tables.Add(ToolsFun.MsDbFun.GetDbTable("SELECT oulOutlayCode as Code, oulOutlayName FROM codOutlayCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1"))
 
         For rowsCount = 0 To DetailDT.Rows.Count - 1
-            DetailDT.Rows(rowsCount)("PrintOutlayName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dtOutlayCodeName, "|", DetailDT.Rows(rowsCount)("PrintOutlayName") & ""), "1~3", "－"), "－", "　")
+            DetailDT.Rows(rowsCount)("PrintOutlayName") = setLevel(ToolsFun.StrFun.GetNameRanks(ToolsFun.StrFun.GetNameRowsAry(dsOutlayCodeName, "|", DetailDT.Rows(rowsCount)("PrintOutlayName") & ""), "1~3", "－"), "－", "　")
         Next
         Return DetailDT
     End Function

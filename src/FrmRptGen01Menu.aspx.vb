@@ -142,11 +142,11 @@ Partial Public Class FrmRptGen01Menu
 
     Protected Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Dim i As Integer
-        Dim intCopies, strGroupNo As String
+        Dim strCopies, strGroupNo As String
         Dim dt As DataTable
         Dim strPrintParameters As String
         strGroupNo = ""
-        intCopies = "1" '列印份數
+        strCopies = "1" '列印份數
         If strRptFlag = "Gen01" Then
             With GridView1
                 For i = 0 To .Rows.Count - 1
@@ -166,7 +166,7 @@ Partial Public Class FrmRptGen01Menu
             strPrintParameters = strPrintParameters & " ) " & vbCrLf
 
             strGroupNo = " GroupNo"
-            intCopies = "2"
+            strCopies = "2"
             dt = CDC.GetGen01DT(intDefYear, strPrintParameters)
         ElseIf strRptFlag = "Gen03" Then
             Dim strWhere As String = ""
@@ -184,13 +184,13 @@ Partial Public Class FrmRptGen01Menu
             End If
 
             strGroupNo = " GroupNo"
-            intCopies = "2"
+            strCopies = "2"
             dt = CDC.GetGen03DT(intDefYear, strWhere)
         End If
 
         If Not dt Is Nothing Then
             If dt.Rows.Count > 0 Then
-                ExcelHelper.ShowExcelObj.ShowExcel(dt, strRptFlag & ".xls", strGroupNo, CBFormat.Checked, Nothing, True, Nothing, 1, 0, intCopies, Nothing, Nothing, Nothing) '列印檔案
+                ExcelHelper.ShowExcelObj.ShowExcel(dt, strRptFlag & ".xls", strGroupNo, CBFormat.Checked, Nothing, True, Nothing, 1, 0, strCopies, Nothing, Nothing, Nothing) '列印檔案
             Else
                 Show("找不到該筆資料列印。")
             End If

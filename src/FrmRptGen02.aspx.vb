@@ -52,11 +52,11 @@ Partial Public Class FrmRptGen02
 
     Public Shared Sub PrintExcel(ByVal parReportName As String, ByVal objDT As DataTable)
         Dim strGroupNo As String
-        Dim intCopies As String = "1" '列印份數
+        Dim strCopies As String = "1" '列印份數
 
         If Not objDT Is Nothing Then
             If objDT.Rows.Count > 0 Then
-                ExcelHelper.ShowExcelObj.ShowExcel(objDT, parReportName & ".xls", strGroupNo, True, Nothing, True, Nothing, 1, 0, intCopies, Nothing, Nothing, Nothing) '列印檔案
+                ExcelHelper.ShowExcelObj.ShowExcel(objDT, parReportName & ".xls", strGroupNo, True, Nothing, True, Nothing, 1, 0, strCopies, Nothing, Nothing, Nothing) '列印檔案
             Else
                 Show("找不到該筆資料列印。")
             End If
